@@ -2,8 +2,8 @@ Public Class CoordinateSolver
     Const Pi As Double = 3.1415926535898
     Dim a, b, C, alpha, e, e2, w, V, B1, L1, B2, L2, S, A1, A2 As Double
     Dim ellipsetype As Integer
-    Dim flag_a, flag_r, flag_b, flag_d, flag_endhigh As Boolean
-    Dim hh0, rr0, bb0, dd0, hhee0 As Double
+    Public flag_a, flag_r, flag_b, flag_d, flag_endhigh As Boolean
+    Public hh0, rr0, bb0, dd0, hhee0 As Double
     Dim col_lon, col_lat, col_radius, col_high, col_direct, col_theta, col_cellname As Double
     Dim col_downtile As Double
     Dim informationtext As String
