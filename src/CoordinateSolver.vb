@@ -40,11 +40,13 @@ Public Class CoordinateSolver
                 A2 = 270
                 B2 = 0
                 L2 = L1 + S / a * 180 / Pi
+                Computation = L2 & "," & B2
             End If
             If A1 = 270 Then
                 A2 = 90
                 B2 = 0
                 L2 = L1 - S / a * 180 / Pi
+                Computation = L2 & "," & B2
             End If
         Else
             ' Converts degrees to radians here; computerw must run after this because it takes the
@@ -67,7 +69,7 @@ Public Class CoordinateSolver
             ' The product cos u1·sin A1 stays constant along the geodesic, so it fixes u_2 for the
             ' whole line.
             cos_A_alpha = cos_sigma_0 * Math.Sin(A1)
-            sin_A_alpha = cos_sigma_0 * Math.Cos(A1)
+            sin_A_alpha = cos_sigma_0 * Math.Cos(A1) / sin_sigma_0
             ' These are the double-angle forms of a tangent t: sin = 2t/(1+t²) and cos =
             ' (t²−1)/(1+t²). For t = 1 they give 1 and 0.
             sin_u_alpha = 2 * (sin_A_alpha) / (sin_A_alpha ^ 2 + 1)
