@@ -35,7 +35,7 @@ Public Class CoordinateSolver
         Dim tan_belta_2, der_L As Double
         ' On the equator, a bearing of due east or west follows the equator, so the longitude
         ' shifts by S/a radians.
-        If B1 = 0 Then
+        If B1 = 0 And (A1 = 90 Or A1 = 270) Then
             If A1 = 90 Then
                 A2 = 270
                 B2 = 0
@@ -69,11 +69,11 @@ Public Class CoordinateSolver
             ' The product cos u1·sin A1 stays constant along the geodesic, so it fixes u_2 for the
             ' whole line.
             cos_A_alpha = cos_sigma_0 * Math.Sin(A1)
-            sin_A_alpha = cos_sigma_0 * Math.Cos(A1) / sin_sigma_0
-            ' These are the double-angle forms of a tangent t: sin = 2t/(1+t²) and cos =
-            ' (t²−1)/(1+t²). For t = 1 they give 1 and 0.
+            sin_A_alpha = sin_sigma_0 / (cos_sigma_0 * Math.Cos(A1))
+            ' These are the double-angle forms of t = tan σ1 = sin u1/(cos u1·cos A1), which is 0 on
+            ' the equator: sin = 2t/(1+t²) and cos = (1−t²)/(1+t²). For t = 1 they give 1 and 0.
             sin_u_alpha = 2 * (sin_A_alpha) / (sin_A_alpha ^ 2 + 1)
-            cos_u_alpha = (sin_A_alpha ^ 2 - 1) / (sin_A_alpha ^ 2 + 1)
+            cos_u_alpha = (1 - sin_A_alpha ^ 2) / (sin_A_alpha ^ 2 + 1)
 
             u_2 = 1 - cos_A_alpha ^ 2
 

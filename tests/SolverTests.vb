@@ -35,6 +35,8 @@ Public Class SolverTests
         Dim shift = 1000 / 6378245.0 * 180 / Math.PI
         AssertPoint(100 + shift, 0, solver.Computation(0, 100, 90, 1000), 0.000000001)
         AssertPoint(100 - shift, 0, solver.Computation(0, 100, 270, 1000), 0.000000001)
+        ' Other bearings from the equator take the general formula.
+        AssertPoint(96.905069788, -8.49367615, solver.Computation(0, 100, 200, 1000000), 0.000001)
     End Sub
 
     <Fact>
