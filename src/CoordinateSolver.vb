@@ -40,13 +40,13 @@ Public Class CoordinateSolver
                 A2 = 270
                 B2 = 0
                 L2 = L1 + S / a * 180 / Pi
-                Computation = L2 & "," & B2
+                Computation = L2.ToString(CultureInfo.InvariantCulture) & "," & B2.ToString(CultureInfo.InvariantCulture)
             End If
             If A1 = 270 Then
                 A2 = 90
                 B2 = 0
                 L2 = L1 - S / a * 180 / Pi
-                Computation = L2 & "," & B2
+                Computation = L2.ToString(CultureInfo.InvariantCulture) & "," & B2.ToString(CultureInfo.InvariantCulture)
             End If
         Else
             ' Converts degrees to radians here; computerw must run after this because it takes the
@@ -138,7 +138,7 @@ Public Class CoordinateSolver
                 End If
             End If
             ' The result is "longitude,latitude" in degrees.
-            Computation = L2 & "," & B2
+            Computation = L2.ToString(CultureInfo.InvariantCulture) & "," & B2.ToString(CultureInfo.InvariantCulture)
         End If
     End Function
     Private Function rad(ByVal angle_d As Double) As Double
@@ -209,7 +209,7 @@ Public Class CoordinateSolver
         For temp_x = -supportpointnumber / 2 To supportpointnumber / 2
 
             ' Each point is written as "lon,lat,height" followed by a space.
-            temp_value = temp_value & Computation(y, x, ang + delta_theta * temp_x, temp_radius) & "," & temp_ee_high & " "
+            temp_value = temp_value & Computation(y, x, ang + delta_theta * temp_x, temp_radius) & "," & temp_ee_high.ToString(CultureInfo.InvariantCulture) & " "
         Next
         getcoordslist = temp_value
     End Function
