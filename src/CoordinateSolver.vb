@@ -32,7 +32,7 @@ Public Class CoordinateSolver
         S = DISTANCE
         Call getellipseparameter()
         Dim m0, m2, m4 As Double
-        Dim tan_belta_2, der_L As Double
+        Dim sin_u2, der_L As Double
         ' On the equator, a bearing of due east or west follows the equator, so the longitude
         ' shifts by S/a radians.
         If B1 = 0 And (A1 = 90 Or A1 = 270) Then
@@ -59,28 +59,28 @@ Public Class CoordinateSolver
             Dim e2_u, e1 As Double
             e1 = e
 
-            Dim sin_A_alpha, cos_A_alpha, cos_u_alpha, sin_u_alpha, u_2, cos_sin_delta0, cos_u0, u0, sin_delta0 As Double
-            Dim sin_sigma_0, cos_sigma_0, sigma, tan_L_lange As Double
+            Dim tan_sigma1, sin_A0, cos_2sigma1, sin_2sigma1, cos_A0_squared, alpha_coef, beta_coef, sigma0, cos_2sigma1_2sigma0 As Double
+            Dim sin_u1, cos_u1, sigma, lambda As Double
 
             ' These are the sine and cosine of the reduced latitude: sin u = sin B·√(1−e²)/W and
             ' cos u = cos B/W.
-            sin_sigma_0 = (Math.Sin(B1) * Math.Sqrt(1 - e1 * e1)) / w
-            cos_sigma_0 = Math.Cos(B1) / w
-            ' The product cos u1·sin A1 stays constant along the geodesic, so it fixes u_2 for the
-            ' whole line.
-            cos_A_alpha = cos_sigma_0 * Math.Sin(A1)
-            sin_A_alpha = sin_sigma_0 / (cos_sigma_0 * Math.Cos(A1))
+            sin_u1 = (Math.Sin(B1) * Math.Sqrt(1 - e1 * e1)) / w
+            cos_u1 = Math.Cos(B1) / w
+            ' The product cos u1·sin A1 stays constant along the geodesic: it is sin A0, where A0 is the
+            ' azimuth at which the line crosses the equator.
+            sin_A0 = cos_u1 * Math.Sin(A1)
+            tan_sigma1 = sin_u1 / (cos_u1 * Math.Cos(A1))
             ' These are the double-angle forms of t = tan σ1 = sin u1/(cos u1·cos A1), which is 0 on
             ' the equator: sin = 2t/(1+t²) and cos = (1−t²)/(1+t²). For t = 1 they give 1 and 0.
-            sin_u_alpha = 2 * (sin_A_alpha) / (sin_A_alpha ^ 2 + 1)
-            cos_u_alpha = (1 - sin_A_alpha ^ 2) / (sin_A_alpha ^ 2 + 1)
+            sin_2sigma1 = 2 * (tan_sigma1) / (tan_sigma1 ^ 2 + 1)
+            cos_2sigma1 = (1 - tan_sigma1 ^ 2) / (tan_sigma1 ^ 2 + 1)
 
-            u_2 = 1 - cos_A_alpha ^ 2
+            cos_A0_squared = 1 - sin_A0 ^ 2
 
-            ' e2 is the second eccentricity here but is overwritten with e squared further down.
-            ' getellipseparameter therefore has to run on every call to restore it.
+            ' e2 is the second eccentricity here but is overwritten with e squared further down,
+            ' so it is set again on every call.
             e2 = Math.Sqrt(a ^ 2 - b ^ 2) / b
-            e2_u = e2 * e2 * u_2
+            e2_u = e2 * e2 * cos_A0_squared
 
             m0 = b * (1 + e2_u / 4 - 3 * e2_u * e2_u / 64 + 5 * e2_u * e2_u * e2_u / 256)
             m2 = b * (e2_u / 8 - e2_u * e2_u / 32 + 15 * e2_u * e2_u * e2_u / 1024)
@@ -89,49 +89,49 @@ Public Class CoordinateSolver
             ' From here on, e2 holds the square of the first eccentricity, which the longitude
             ' terms use.
             e2 = e1 * e1
-            cos_sin_delta0 = e2 / 2 + e2 * e2 / 8 + e2 * e2 * e2 / 16 - (e2 * e2 / 16 + e2 * e2 * e2 / 16) * u_2 + 3 * e2 * e2 * e2 / 128 * u_2 * u_2
-            cos_u0 = (e2 * e2 / 32 + e2 * e2 * e2 / 32) * u_2 - e2 * e2 * e2 / 64 * u_2 * u_2
-            u0 = (S - (m2 + m4 * cos_u_alpha) * sin_u_alpha) / m0
+            alpha_coef = e2 / 2 + e2 * e2 / 8 + e2 * e2 * e2 / 16 - (e2 * e2 / 16 + e2 * e2 * e2 / 16) * cos_A0_squared + 3 * e2 * e2 * e2 / 128 * cos_A0_squared * cos_A0_squared
+            beta_coef = (e2 * e2 / 32 + e2 * e2 * e2 / 32) * cos_A0_squared - e2 * e2 * e2 / 64 * cos_A0_squared * cos_A0_squared
+            sigma0 = (S - (m2 + m4 * cos_2sigma1) * sin_2sigma1) / m0
 
 
-            Dim cos_delta0 As Double
-            cos_delta0 = sin_u_alpha * Math.Cos(2 * u0) + cos_u_alpha * Math.Sin(2 * u0)
-            sin_delta0 = cos_u_alpha * Math.Cos(2 * u0) - sin_u_alpha * Math.Sin(2 * u0)
-            sigma = u0 + (m2 + 5 * (m4) * sin_delta0) * cos_delta0 / m0
-            der_L = (cos_sin_delta0 * sigma + cos_u0 * (cos_delta0 - sin_u_alpha)) * cos_A_alpha
+            Dim sin_2sigma1_2sigma0 As Double
+            sin_2sigma1_2sigma0 = sin_2sigma1 * Math.Cos(2 * sigma0) + cos_2sigma1 * Math.Sin(2 * sigma0)
+            cos_2sigma1_2sigma0 = cos_2sigma1 * Math.Cos(2 * sigma0) - sin_2sigma1 * Math.Sin(2 * sigma0)
+            sigma = sigma0 + (m2 + 5 * (m4) * cos_2sigma1_2sigma0) * sin_2sigma1_2sigma0 / m0
+            der_L = (alpha_coef * sigma + beta_coef * (sin_2sigma1_2sigma0 - sin_2sigma1)) * sin_A0
 
-            tan_belta_2 = sin_sigma_0 * Math.Cos(sigma) + cos_sigma_0 * Math.Cos(A1) * Math.Sin(sigma)
-            B2 = Math.Atan(tan_belta_2 / (Math.Sqrt(1 - e1 * e1) * Math.Sqrt(1 - tan_belta_2 * tan_belta_2))) * 180 / Pi
-            tan_L_lange = Math.Atan(Math.Sin(A1) * Math.Sin(sigma) / (cos_sigma_0 * Math.Cos(sigma) - sin_sigma_0 * Math.Sin(sigma) * Math.Cos(A1))) * 180 / Pi
+            sin_u2 = sin_u1 * Math.Cos(sigma) + cos_u1 * Math.Cos(A1) * Math.Sin(sigma)
+            B2 = Math.Atan(sin_u2 / (Math.Sqrt(1 - e1 * e1) * Math.Sqrt(1 - sin_u2 * sin_u2))) * 180 / Pi
+            lambda = Math.Atan(Math.Sin(A1) * Math.Sin(sigma) / (cos_u1 * Math.Cos(sigma) - sin_u1 * Math.Sin(sigma) * Math.Cos(A1))) * 180 / Pi
             ' Atan only returns −90..90, so the signs of sin A1 and of the ratio choose the real
             ' quadrant of the longitude difference.
             If Math.Sin(A1) > 0 Then
-                If Math.Sin(A1) * Math.Sin(sigma) / (cos_sigma_0 * Math.Cos(sigma) - sin_sigma_0 * Math.Sin(sigma) * Math.Cos(A1)) > 0 Then
-                    tan_L_lange = Math.Abs(tan_L_lange)
+                If Math.Sin(A1) * Math.Sin(sigma) / (cos_u1 * Math.Cos(sigma) - sin_u1 * Math.Sin(sigma) * Math.Cos(A1)) > 0 Then
+                    lambda = Math.Abs(lambda)
                 Else
-                    tan_L_lange = 180 - Math.Abs(tan_L_lange)
+                    lambda = 180 - Math.Abs(lambda)
                 End If
             Else
-                If Math.Sin(A1) * Math.Sin(sigma) / (cos_sigma_0 * Math.Cos(sigma) - sin_sigma_0 * Math.Sin(sigma) * Math.Cos(A1)) > 0 Then
-                    tan_L_lange = Math.Abs(tan_L_lange) - 180
+                If Math.Sin(A1) * Math.Sin(sigma) / (cos_u1 * Math.Cos(sigma) - sin_u1 * Math.Sin(sigma) * Math.Cos(A1)) > 0 Then
+                    lambda = Math.Abs(lambda) - 180
                 Else
-                    tan_L_lange = -Math.Abs(tan_L_lange)
+                    lambda = -Math.Abs(lambda)
                 End If
             End If
 
-            L2 = L1 * 180 / Pi + tan_L_lange - der_L * 180 / Pi
+            L2 = L1 * 180 / Pi + lambda - der_L * 180 / Pi
 
-            A2 = Math.Atan(cos_sigma_0 * Math.Sin(A1) / (cos_sigma_0 * Math.Cos(sigma) * Math.Cos(A1) - sin_sigma_0 * Math.Sin(sigma))) * 180 / Pi
+            A2 = Math.Atan(cos_u1 * Math.Sin(A1) / (cos_u1 * Math.Cos(sigma) * Math.Cos(A1) - sin_u1 * Math.Sin(sigma))) * 180 / Pi
             ' The same quadrant rule is applied to the back azimuth, which ends up in degrees from
             ' 0 to 360.
             If Math.Sin(A1) > 0 Then
-                If cos_sigma_0 * Math.Sin(A1) / (cos_sigma_0 * Math.Cos(sigma) * Math.Cos(A1) - sin_sigma_0 * Math.Sin(sigma)) > 0 Then
+                If cos_u1 * Math.Sin(A1) / (cos_u1 * Math.Cos(sigma) * Math.Cos(A1) - sin_u1 * Math.Sin(sigma)) > 0 Then
                     A2 = 180 + Math.Abs(A2)
                 Else
                     A2 = 360 - Math.Abs(A2)
                 End If
             Else
-                If cos_sigma_0 * Math.Sin(A1) / (cos_sigma_0 * Math.Cos(sigma) * Math.Cos(A1) - sin_sigma_0 * Math.Sin(sigma)) > 0 Then
+                If cos_u1 * Math.Sin(A1) / (cos_u1 * Math.Cos(sigma) * Math.Cos(A1) - sin_u1 * Math.Sin(sigma)) > 0 Then
                     A2 = Math.Abs(A2)
                 Else
                     A2 = 180 - Math.Abs(A2)
