@@ -56,15 +56,14 @@ Public Class CoordinateSolver
             A1 = rad(A1)
             computerw()
             '求解基本参数
-            Dim e2_u, e1 As Double
-            e1 = e
+            Dim e2_u As Double
 
             Dim tan_sigma1, sin_A0, cos_2sigma1, sin_2sigma1, cos_A0_squared, alpha_coef, beta_coef, sigma0, cos_2sigma1_2sigma0 As Double
             Dim sin_u1, cos_u1, sigma, lambda As Double
 
             ' These are the sine and cosine of the reduced latitude: sin u = sin B·√(1−e²)/W and
             ' cos u = cos B/W.
-            sin_u1 = (Math.Sin(B1) * Math.Sqrt(1 - e1 * e1)) / w
+            sin_u1 = (Math.Sin(B1) * Math.Sqrt(1 - e * e)) / w
             cos_u1 = Math.Cos(B1) / w
             ' The product cos u1·sin A1 stays constant along the geodesic: it is sin A0, where A0 is the
             ' azimuth at which the line crosses the equator.
@@ -72,7 +71,7 @@ Public Class CoordinateSolver
             tan_sigma1 = sin_u1 / (cos_u1 * Math.Cos(A1))
             ' These are the double-angle forms of t = tan σ1 = sin u1/(cos u1·cos A1), which is 0 on
             ' the equator: sin = 2t/(1+t²) and cos = (1−t²)/(1+t²). For t = 1 they give 1 and 0.
-            sin_2sigma1 = 2 * (tan_sigma1) / (tan_sigma1 ^ 2 + 1)
+            sin_2sigma1 = 2 * tan_sigma1 / (tan_sigma1 ^ 2 + 1)
             cos_2sigma1 = (1 - tan_sigma1 ^ 2) / (tan_sigma1 ^ 2 + 1)
 
             cos_A0_squared = 1 - sin_A0 ^ 2
@@ -88,7 +87,7 @@ Public Class CoordinateSolver
 
             ' From here on, e2 holds the square of the first eccentricity, which the longitude
             ' terms use.
-            e2 = e1 * e1
+            e2 = e * e
             alpha_coef = e2 / 2 + e2 * e2 / 8 + e2 * e2 * e2 / 16 - (e2 * e2 / 16 + e2 * e2 * e2 / 16) * cos_A0_squared + 3 * e2 * e2 * e2 / 128 * cos_A0_squared * cos_A0_squared
             beta_coef = (e2 * e2 / 32 + e2 * e2 * e2 / 32) * cos_A0_squared - e2 * e2 * e2 / 64 * cos_A0_squared * cos_A0_squared
             sigma0 = (S - (m2 + m4 * cos_2sigma1) * sin_2sigma1) / m0
@@ -97,11 +96,11 @@ Public Class CoordinateSolver
             Dim sin_2sigma1_2sigma0 As Double
             sin_2sigma1_2sigma0 = sin_2sigma1 * Math.Cos(2 * sigma0) + cos_2sigma1 * Math.Sin(2 * sigma0)
             cos_2sigma1_2sigma0 = cos_2sigma1 * Math.Cos(2 * sigma0) - sin_2sigma1 * Math.Sin(2 * sigma0)
-            sigma = sigma0 + (m2 + 5 * (m4) * cos_2sigma1_2sigma0) * sin_2sigma1_2sigma0 / m0
+            sigma = sigma0 + (m2 + 5 * m4 * cos_2sigma1_2sigma0) * sin_2sigma1_2sigma0 / m0
             der_L = (alpha_coef * sigma + beta_coef * (sin_2sigma1_2sigma0 - sin_2sigma1)) * sin_A0
 
             sin_u2 = sin_u1 * Math.Cos(sigma) + cos_u1 * Math.Cos(A1) * Math.Sin(sigma)
-            B2 = Math.Atan(sin_u2 / (Math.Sqrt(1 - e1 * e1) * Math.Sqrt(1 - sin_u2 * sin_u2))) * 180 / Pi
+            B2 = Math.Atan(sin_u2 / (Math.Sqrt(1 - e * e) * Math.Sqrt(1 - sin_u2 * sin_u2))) * 180 / Pi
             lambda = Math.Atan(Math.Sin(A1) * Math.Sin(sigma) / (cos_u1 * Math.Cos(sigma) - sin_u1 * Math.Sin(sigma) * Math.Cos(A1))) * 180 / Pi
             ' Atan only returns −90..90, so the signs of sin A1 and of the ratio choose the real
             ' quadrant of the longitude difference.
