@@ -150,7 +150,7 @@ Public Class CoordinateSolver
         Dim temp_value As String
         Dim temp_x As Integer
         Dim temp_radius As Double
-        Dim temp_theta, temp_high As String
+        Dim temp_theta, temp_high As Double
         If flag_a Then
             temp_high = hh0
         Else
@@ -182,7 +182,7 @@ Public Class CoordinateSolver
         ' A nonzero downtilt replaces the radius with height/tan(tilt). For example, 30 m at 6°
         ' gives about 285 m.
         If downtile <> 0 Then
-            temp_radius = temp_high * 1 / Math.Tan(downtile * Pi / 180)
+            temp_radius = temp_high / Math.Tan(downtile * Pi / 180)
         End If
         If flag_b Then
             ' With flag_b set, a beamwidth of 360 is still kept, so the sector becomes a full
